@@ -91,7 +91,7 @@ Public Class cBuildings
 
                 ' The mesh is re-seated on the terrain height at its new point, not at the
                 ' flattened height.
-                Building(cThing).Mesh.SetPosition(mThings.x * 32, Renderer.Land.Lx.GetHeight(mThings.x * 32, mThings.z * 32), mThings.z * 32)
+                Building(cThing).Mesh.SetPosition(mThings.x * 32, Renderer.Land.Landscape.GetHeight(mThings.x * 32, mThings.z * 32), mThings.z * 32)
             End If
 
         Next
@@ -215,7 +215,7 @@ Public Class cBuildings
                 Building(tID).Z = Z
                 Building(tID).Xsize = 4
                 Building(tID).Zsize = 4
-                Building(tID).Mesh.SetPosition((X * 32) + (Building(tID).Xsize * 16), Renderer.Land.Lx.GetHeight((X * 32) + (Building(tID).Xsize * 16), (Z * 32) + (Building(tID).Zsize * 16)), (Z * 32) + (Building(tID).Zsize * 16))
+                Building(tID).Mesh.SetPosition((X * 32) + (Building(tID).Xsize * 16), Renderer.Land.Landscape.GetHeight((X * 32) + (Building(tID).Xsize * 16), (Z * 32) + (Building(tID).Zsize * 16)), (Z * 32) + (Building(tID).Zsize * 16))
                 Building(tID).Rotation = Rotation
                 Building(tID).BuildingType = E_BuildingType.BT_FWTrain
 
@@ -225,7 +225,7 @@ Public Class cBuildings
                 Building(tID).Z = Z
                 Building(tID).Xsize = 3
                 Building(tID).Zsize = 3
-                Building(tID).Mesh.SetPosition((X * 32) + (Building(tID).Xsize * 16), Renderer.Land.Lx.GetHeight((X * 32) + (Building(tID).Xsize * 16), (Z * 32) + (Building(tID).Zsize * 16)), (Z * 32) + (Building(tID).Zsize * 16))
+                Building(tID).Mesh.SetPosition((X * 32) + (Building(tID).Xsize * 16), Renderer.Land.Landscape.GetHeight((X * 32) + (Building(tID).Xsize * 16), (Z * 32) + (Building(tID).Zsize * 16)), (Z * 32) + (Building(tID).Zsize * 16))
                 Building(tID).Rotation = Rotation
                 Building(tID).BuildingType = E_BuildingType.BT_WTrain
 
@@ -235,7 +235,7 @@ Public Class cBuildings
                 Building(tID).Z = Z
                 Building(tID).Xsize = 3
                 Building(tID).Zsize = 3
-                Building(tID).Mesh.SetPosition((X * 32) + (Building(tID).Xsize * 16), Renderer.Land.Lx.GetHeight((X * 32) + (Building(tID).Xsize * 16), (Z * 32) + (Building(tID).Zsize * 16)), (Z * 32) + (Building(tID).Zsize * 16))
+                Building(tID).Mesh.SetPosition((X * 32) + (Building(tID).Xsize * 16), Renderer.Land.Landscape.GetHeight((X * 32) + (Building(tID).Xsize * 16), (Z * 32) + (Building(tID).Zsize * 16)), (Z * 32) + (Building(tID).Zsize * 16))
                 Building(tID).Rotation = Rotation
                 Building(tID).BuildingType = E_BuildingType.BT_SmallHut
 
@@ -245,7 +245,7 @@ Public Class cBuildings
                 Building(tID).Z = Z
                 Building(tID).Xsize = 3
                 Building(tID).Zsize = 3
-                Building(tID).Mesh.SetPosition((X * 32) + (Building(tID).Xsize * 16), Renderer.Land.Lx.GetHeight((X * 32) + (Building(tID).Xsize * 16), (Z * 32) + (Building(tID).Zsize * 16)), (Z * 32) + (Building(tID).Zsize * 16))
+                Building(tID).Mesh.SetPosition((X * 32) + (Building(tID).Xsize * 16), Renderer.Land.Landscape.GetHeight((X * 32) + (Building(tID).Xsize * 16), (Z * 32) + (Building(tID).Zsize * 16)), (Z * 32) + (Building(tID).Zsize * 16))
                 Building(tID).Rotation = Rotation
                 Building(tID).BuildingType = E_BuildingType.BT_MediumHut
 
@@ -255,7 +255,7 @@ Public Class cBuildings
                 Building(tID).Z = Z
                 Building(tID).Xsize = 3
                 Building(tID).Zsize = 3
-                Building(tID).Mesh.SetPosition((X * 32) + (Building(tID).Xsize * 16), Renderer.Land.Lx.GetHeight((X * 32) + (Building(tID).Xsize * 16), (Z * 32) + (Building(tID).Zsize * 16)), (Z * 32) + (Building(tID).Zsize * 16))
+                Building(tID).Mesh.SetPosition((X * 32) + (Building(tID).Xsize * 16), Renderer.Land.Landscape.GetHeight((X * 32) + (Building(tID).Xsize * 16), (Z * 32) + (Building(tID).Zsize * 16)), (Z * 32) + (Building(tID).Zsize * 16))
                 Building(tID).Rotation = Rotation
                 Building(tID).BuildingType = E_BuildingType.BT_LargeHut
 
@@ -265,7 +265,7 @@ Public Class cBuildings
                 Building(tID).Z = Z
                 Building(tID).Xsize = 1
                 Building(tID).Zsize = 1
-                Building(tID).Mesh.SetPosition((X * 32) + (Building(tID).Xsize * 16), Renderer.Land.Lx.GetHeight((X * 32) + (Building(tID).Xsize * 16), (Z * 32) + (Building(tID).Zsize * 16)), (Z * 32) + (Building(tID).Zsize * 16))
+                Building(tID).Mesh.SetPosition((X * 32) + (Building(tID).Xsize * 16), Renderer.Land.Landscape.GetHeight((X * 32) + (Building(tID).Xsize * 16), (Z * 32) + (Building(tID).Zsize * 16)), (Z * 32) + (Building(tID).Zsize * 16))
                 Building(tID).Rotation = Rotation
                 Building(tID).BuildingType = E_BuildingType.BT_Campfire
 
@@ -275,7 +275,7 @@ Public Class cBuildings
                 Building(tID).Z = Z
                 Building(tID).Xsize = 5
                 Building(tID).Zsize = 5
-                Building(tID).Mesh.SetPosition((X * 32) + (Building(tID).Xsize * 16), Renderer.Land.Lx.GetHeight((X * 32) + (Building(tID).Xsize * 16), (Z * 32) + (Building(tID).Zsize * 16)), (Z * 32) + (Building(tID).Zsize * 16))
+                Building(tID).Mesh.SetPosition((X * 32) + (Building(tID).Xsize * 16), Renderer.Land.Landscape.GetHeight((X * 32) + (Building(tID).Xsize * 16), (Z * 32) + (Building(tID).Zsize * 16)), (Z * 32) + (Building(tID).Zsize * 16))
                 Building(tID).Rotation = Rotation
                 Building(tID).BuildingType = E_BuildingType.BT_Temple
 
@@ -285,7 +285,7 @@ Public Class cBuildings
                 Building(tID).Z = Z
                 Building(tID).Xsize = 2
                 Building(tID).Zsize = 2
-                Building(tID).Mesh.SetPosition((X * 32) + (Building(tID).Xsize * 16), Renderer.Land.Lx.GetHeight((X * 32) + (Building(tID).Xsize * 16), (Z * 32) + (Building(tID).Zsize * 16)), (Z * 32) + (Building(tID).Zsize * 16))
+                Building(tID).Mesh.SetPosition((X * 32) + (Building(tID).Xsize * 16), Renderer.Land.Landscape.GetHeight((X * 32) + (Building(tID).Xsize * 16), (Z * 32) + (Building(tID).Zsize * 16)), (Z * 32) + (Building(tID).Zsize * 16))
                 Building(tID).Rotation = Rotation
                 Building(tID).BuildingType = E_BuildingType.BT_SpyTrain
 
@@ -295,7 +295,7 @@ Public Class cBuildings
                 Building(tID).Z = Z
                 Building(tID).Xsize = 1
                 Building(tID).Zsize = 1
-                Building(tID).Mesh.SetPosition((X * 32) + (Building(tID).Xsize * 16), Renderer.Land.Lx.GetHeight((X * 32) + (Building(tID).Xsize * 16), (Z * 32) + (Building(tID).Zsize * 16)), (Z * 32) + (Building(tID).Zsize * 16))
+                Building(tID).Mesh.SetPosition((X * 32) + (Building(tID).Xsize * 16), Renderer.Land.Landscape.GetHeight((X * 32) + (Building(tID).Xsize * 16), (Z * 32) + (Building(tID).Zsize * 16)), (Z * 32) + (Building(tID).Zsize * 16))
                 Building(tID).Rotation = Rotation
                 Building(tID).BuildingType = E_BuildingType.BT_Tower
 
@@ -305,7 +305,7 @@ Public Class cBuildings
                 Building(tID).Z = Z
                 Building(tID).Xsize = 4
                 Building(tID).Zsize = 4
-                Building(tID).Mesh.SetPosition((X * 32) + (Building(tID).Xsize * 16), Renderer.Land.Lx.GetHeight((X * 32) + (Building(tID).Xsize * 16), (Z * 32) + (Building(tID).Zsize * 16)), (Z * 32) + (Building(tID).Zsize * 16))
+                Building(tID).Mesh.SetPosition((X * 32) + (Building(tID).Xsize * 16), Renderer.Land.Landscape.GetHeight((X * 32) + (Building(tID).Xsize * 16), (Z * 32) + (Building(tID).Zsize * 16)), (Z * 32) + (Building(tID).Zsize * 16))
                 Building(tID).Rotation = Rotation
                 Building(tID).BuildingType = E_BuildingType.BT_RS_Pillars
 
@@ -315,7 +315,7 @@ Public Class cBuildings
                 Building(tID).Z = Z
                 Building(tID).Xsize = 3
                 Building(tID).Zsize = 3
-                Building(tID).Mesh.SetPosition((X * 32) + (Building(tID).Xsize * 16), Renderer.Land.Lx.GetHeight((X * 32) + (Building(tID).Xsize * 16), (Z * 32) + (Building(tID).Zsize * 16)), (Z * 32) + (Building(tID).Zsize * 16))
+                Building(tID).Mesh.SetPosition((X * 32) + (Building(tID).Xsize * 16), Renderer.Land.Landscape.GetHeight((X * 32) + (Building(tID).Xsize * 16), (Z * 32) + (Building(tID).Zsize * 16)), (Z * 32) + (Building(tID).Zsize * 16))
                 Building(tID).Rotation = Rotation
                 Building(tID).BuildingType = E_BuildingType.BT_BoatHut
 
@@ -325,7 +325,7 @@ Public Class cBuildings
                 Building(tID).Z = Z
                 Building(tID).Xsize = 3
                 Building(tID).Zsize = 3
-                Building(tID).Mesh.SetPosition((X * 32) + (Building(tID).Xsize * 16), Renderer.Land.Lx.GetHeight((X * 32) + (Building(tID).Xsize * 16), (Z * 32) + (Building(tID).Zsize * 16)), (Z * 32) + (Building(tID).Zsize * 16))
+                Building(tID).Mesh.SetPosition((X * 32) + (Building(tID).Xsize * 16), Renderer.Land.Landscape.GetHeight((X * 32) + (Building(tID).Xsize * 16), (Z * 32) + (Building(tID).Zsize * 16)), (Z * 32) + (Building(tID).Zsize * 16))
                 Building(tID).Rotation = Rotation
                 Building(tID).BuildingType = E_BuildingType.BT_BalloonHut
 
@@ -364,7 +364,7 @@ Public Class cBuildings
         Next
 
         ' Applies all queued height edits in one flush, after the loops finish.
-        Renderer.Land.Lx.FlushHeightChanges()
+        Renderer.Land.Landscape.FlushHeightChanges()
 
     End Sub
 

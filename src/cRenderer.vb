@@ -44,7 +44,7 @@ Public Class cRenderer
         Objs.OffsetObjectPoints(0, 1)
         BuildMgr.OffsetBuildingPoints(0, 1)
         UnitMgr.OffsetUnitPoints(0, 1)
-        My.Forms.Form1.Timer1.Enabled = True
+        My.Forms.Form1.RefreshTimer.Enabled = True
     End Sub
     ''' <summary>
     ''' Codes 1 and 2 step X up or down and codes 1 and 2 step Z. A beats D and S beats W when both

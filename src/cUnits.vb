@@ -70,7 +70,7 @@ Public Class cUnits
                 If tmpPos.z > 127 Then tmpPos.z = 1
                 If tmpPos.z < 1 Then tmpPos.z = 127
                 'scale positions
-                Unit(lp).Mesh.SetPosition(tmpPos.x * 32, boss.Land.Lx.GetHeight(tmpPos.x * 32, tmpPos.z * 32), tmpPos.z * 32)
+                Unit(lp).Mesh.SetPosition(tmpPos.x * 32, boss.Land.Landscape.GetHeight(tmpPos.x * 32, tmpPos.z * 32), tmpPos.z * 32)
             End If
         Next
     End Sub
@@ -106,7 +106,7 @@ Public Class cUnits
             If UType = E_UnitTypes.U_SHAMAN Then TexID = boss.Globals.GetTex("p_shaman" & boss.Objs.Owner(PlayerID))
 
             ' X is mirrored against the land width, so X 10 gives width + 540 - 160 = width + 380.
-            Unit(localid).Mesh = boss.Scene.CreateBillboard(TexID, boss.Land.Lx.GetLandRealWidth + 540 - (X * 16), boss.Land.Lx.GetHeight(X * 16, Z * 16), Z * 16 + 64, 64, 64, "unit" & localid)
+            Unit(localid).Mesh = boss.Scene.CreateBillboard(TexID, boss.Land.Landscape.GetLandRealWidth + 540 - (X * 16), boss.Land.Landscape.GetHeight(X * 16, Z * 16), Z * 16 + 64, 64, 64, "unit" & localid)
             Unit(localid).Mesh.SetLightingMode(1) : Unit(localid).Mesh.SetCullMode(1)
             Unit(localid).PlayerID = PlayerID
         End If

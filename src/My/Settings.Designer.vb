@@ -43,6 +43,15 @@ Namespace My
             End Get
         End Property
     End Class
+
+    <Global.Microsoft.VisualBasic.HideModuleNameAttribute()> _
+    Friend Module MySettingsProperty
+        Friend ReadOnly Property Settings() As Global.MapPreview2.My.MySettings
+            Get
+                Return Global.MapPreview2.My.MySettings.Default
+            End Get
+        End Property
+    End Module
 End Namespace
 
 <Global.System.Diagnostics.DebuggerNonUserCodeAttribute(),  _
