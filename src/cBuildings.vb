@@ -53,8 +53,23 @@ Public Class cBuildings
     Public SX, SZ As Integer
 
 
+    ''' <summary>
+    ''' Registers every template that CreateBuilding looks up: one set per owner 0 to 3, keyed and
+    ''' loaded as the type name plus Objs.Owner(n), and the pillar that all owners share.
+    ''' </summary>
     Public Sub New(ByVal myboss As cRenderer)
         Renderer = myboss
+        Dim Template As TVMesh
+        For lp As Integer = 0 To 3
+            For Each Key As String In New String() {"BuildingCol_Small", "BuildingCol_Big", "BuildingCol_SpyTrain", "BuildingCol_FWTrain", "BuildingCol_BoatHut", "BuildingCol_WarTower", "BuildingCol_BalloonHut"}
+                Template = Renderer.Scene.CreateMeshBuilder
+                Template.LoadXFile(Renderer.BasePath & Key & Renderer.Objs.Owner(lp))
+                Renderer.oManager.AddObject(Key & Renderer.Objs.Owner(lp), Template)
+            Next
+        Next
+        Template = Renderer.Scene.CreateMeshBuilder
+        Template.LoadXFile(Renderer.BasePath & "\buildings\pillar\pillar.x")
+        Renderer.oManager.AddObject("BuildingCol_RS_Pillar", Template)
     End Sub
 
     ''' <summary>

@@ -19,4 +19,25 @@ Public Class ViewerTests
         Assert.Equal(0, R.Land.GetLandHeight(10, 10))
     End Sub
 
+    <Fact>
+    Public Sub LevelWithBuildingsAndShamanLoads()
+        ' A small hut of owner 1 and a shaman of owner 2 on ground of height 60/6+3 = 13.
+        Load(Level(Function(i, j) 60S, Entry(1, 2, 1, 100, 60), Entry(7, 1, 2, 40, 50)))
+        Assert.Equal(2, R.BuildMgr.NumberOfBuildings)
+        ' Hut cell X = 127 - CInt(100/2 - 2) - 3 = 76, Z = CInt(60/2 - 2) + 2 = 30, 3 by 3 cells.
+        Dim Hut As TV_3DVECTOR = R.BuildMgr.Building(1).Mesh.GetPosition
+        Assert.Equal({76 * 32 + 48, 13, 30 * 32 + 48}, {Hut.x, Hut.y, Hut.z})
+        For X As Integer = 76 To 79
+            For Z As Integer = 30 To 33
+                Assert.Equal(13, R.Land.GetLandHeight(X, Z))
+            Next
+        Next
+        Assert.Equal(cBuildings.E_BuildingType.BT_RS_Pillars, R.BuildMgr.Building(2).BuildingType)
+        Assert.NotNull(R.BuildMgr.Building(2).Mesh)
+        Assert.Equal(1, R.UnitMgr.NumberOfUnits)
+        Assert.Equal(2, R.UnitMgr.Unit(1).PlayerID)
+        Dim Shaman As TV_3DVECTOR = R.UnitMgr.Unit(1).Mesh.GetPosition
+        Assert.Equal({14 * 256 + 540 - 40 * 16, 13, 50 * 16 + 64}, {Shaman.x, Shaman.y, Shaman.z})
+    End Sub
+
 End Class
