@@ -6,7 +6,8 @@ Public MustInherit Class Viewer
     Implements IDisposable
 
     Protected ReadOnly F As Form1 = My.Forms.Form1
-    Private ReadOnly Files As New List(Of String)
+    ''' <summary>Holds the level files, and nothing that the file dialog would make thumbnails of.</summary>
+    Private ReadOnly Folder As String = IO.Directory.CreateDirectory(IO.Path.Combine(IO.Path.GetTempPath, IO.Path.GetRandomFileName)).FullName
 
     Protected Sub New()
         F.Show()
@@ -25,9 +26,7 @@ Public MustInherit Class Viewer
 
     Public Sub Dispose() Implements IDisposable.Dispose
         F.Dispose()
-        For Each File As String In Files
-            IO.File.Delete(File)
-        Next
+        IO.Directory.Delete(Folder, True)
     End Sub
 
     ''' <summary>One map entry: the nine bytes that lead it, then 46 zero bytes.</summary>
@@ -42,8 +41,7 @@ Public MustInherit Class Viewer
     ''' from byte 81987 the entries in turn, then zeros.
     ''' </summary>
     Protected Function Level(ByVal Height As Func(Of Integer, Integer, Short), ByVal ParamArray Entries As Byte()()) As String
-        Dim Path As String = IO.Path.GetTempFileName
-        Files.Add(Path)
+        Dim Path As String = IO.Path.Combine(Folder, IO.Path.GetRandomFileName)
         Using W As New IO.BinaryWriter(IO.File.Create(Path))
             For i As Integer = 127 To 0 Step -1
                 For j As Integer = 0 To 127
@@ -74,6 +72,7 @@ Public MustInherit Class Viewer
                 Next
             End Sub
         Answer.Start()
+        F.MapDialog.InitialDirectory = Folder
         F.LoadButton.PerformClick()
         Answer.Dispose()
     End Sub
