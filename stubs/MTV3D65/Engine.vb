@@ -13,6 +13,20 @@ Friend Module EngineState
         If DebugFile <> "" Then IO.File.AppendAllText(DebugFile, "File not found: " & FileName & Environment.NewLine)
         Return False
     End Function
+
+    ''' <summary>Gives the name a new id, one above every id handed out so far, from 1.</summary>
+    Friend Function Register(ByVal Names As Dictionary(Of String, Integer), ByVal Name As String) As Integer
+        Dim ID As Integer = Names.Values.DefaultIfEmpty().Max() + 1
+        Names(Name) = ID
+        Return ID
+    End Function
+
+    ''' <summary>The id of a name, 0 for an unknown name.</summary>
+    Friend Function Lookup(ByVal Names As Dictionary(Of String, Integer), ByVal Name As String) As Integer
+        Dim ID As Integer
+        Names.TryGetValue(Name, ID)
+        Return ID
+    End Function
 End Module
 
 Public Class TVEngine
@@ -48,9 +62,7 @@ Public Class TVTextureFactory
     ''' <summary>Gives the texture a new id from 1 under its name; a missing file gives a blank texture.</summary>
     Public Function LoadTexture(ByVal FileName As String, Optional ByVal Name As String = "", Optional ByVal Width As Integer = -1, Optional ByVal Height As Integer = -1, Optional ByVal ColorKey As CONST_TV_COLORKEY = 0) As Integer
         Found(FileName)
-        Dim ID As Integer = Textures.Count + 1
-        Textures(Name) = ID
-        Return ID
+        Return Register(Textures, Name)
     End Function
 End Class
 
@@ -63,33 +75,22 @@ Public Class TVGlobals
         Vector.x = x : Vector.y = y : Vector.z = z
     End Function
 
-    ''' <summary>The id of a texture by name, 0 for an unknown name.</summary>
     Public Function GetTex(ByVal Name As String) As Integer
-        Dim ID As Integer
-        Textures.TryGetValue(Name, ID)
-        Return ID
+        Return Lookup(Textures, Name)
     End Function
 
     Public Function GetLight(ByVal Name As String) As Integer
-        Dim ID As Integer
-        Lights.TryGetValue(Name, ID)
-        Return ID
+        Return Lookup(Lights, Name)
     End Function
 End Class
 
 Public Class TVLightEngine
-    Private Function AddLight(ByVal Name As String) As Integer
-        Dim ID As Integer = Lights.Count + 1
-        Lights(Name) = ID
-        Return ID
-    End Function
-
     Public Function CreateLight(ByRef Light As TV_LIGHT, Optional ByVal Name As String = "") As Integer
-        Return AddLight(Name)
+        Return Register(Lights, Name)
     End Function
 
     Public Function CreatePointLight(ByVal Position As TV_3DVECTOR, ByVal r As Single, ByVal g As Single, ByVal b As Single, ByVal Radius As Single, Optional ByVal Name As String = "", Optional ByVal Specular As Single = 0) As Integer
-        Return AddLight(Name)
+        Return Register(Lights, Name)
     End Function
 
     Public Sub SetLightProperties(ByVal Light As Integer, ByVal Managed As Boolean, ByVal CastShadows As Boolean, ByVal LightMaps As Boolean)
