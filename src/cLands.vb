@@ -94,7 +94,7 @@ Public Class cLands
         Dim Loopy As Integer
         Loopy = 0
 
-        For ii = Loopy To j
+        For ii = Loopy To j - 1
             TX.GetVertex(ii, x, 0, y, z, nx, ny, nz, tu, tv, tu2, col)
             Dim loc As TV_3DVECTOR
             loc.x = x

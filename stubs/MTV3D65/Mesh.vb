@@ -47,17 +47,13 @@ Public Class TVMesh
         Return Vertices.Count
     End Function
 
-    ''' <summary>An index out of range leaves the values as they were.</summary>
     Public Sub GetVertex(ByVal Index As Integer, ByRef x As Single, ByRef y As Single, ByRef z As Single, ByRef nx As Single, ByRef ny As Single, ByRef nz As Single, ByRef tu1 As Single, ByRef tv1 As Single, ByRef tu2 As Single, ByRef tv2 As Single, ByRef Color As Integer)
-        If Index < 0 Or Index >= Vertices.Count Then Exit Sub
         Dim v As Single() = Vertices(Index)
         x = v(0) : y = v(1) : z = v(2) : nx = v(3) : ny = v(4) : nz = v(5)
         tu1 = v(6) : tv1 = v(7) : tu2 = v(8) : tv2 = v(9) : Color = CInt(v(10))
     End Sub
 
-    ''' <summary>An index out of range is ignored.</summary>
     Public Sub SetVertex(ByVal Index As Integer, ByVal x As Single, ByVal y As Single, ByVal z As Single, ByVal nx As Single, ByVal ny As Single, ByVal nz As Single, ByVal tu1 As Single, ByVal tv1 As Single, ByVal tu2 As Single, ByVal tv2 As Single, ByVal Color As Integer)
-        If Index < 0 Or Index >= Vertices.Count Then Exit Sub
         Vertices(Index) = New Single() {x, y, z, nx, ny, nz, tu1, tv1, tu2, tv2, Color}
     End Sub
 
