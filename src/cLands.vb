@@ -255,21 +255,21 @@ Public Class cLands
         If OffsetZ = 1 Then ScrollZ += 1
         If OffsetZ = 2 Then ScrollZ -= 1
 
-        ' Scrolling wraps with period 127, not 128.
-        If ScrollX < 0 Then ScrollX += 127
-        If ScrollZ < 0 Then ScrollZ += 127
-        If ScrollX > 127 Then ScrollX -= 127
-        If ScrollZ > 127 Then ScrollZ -= 127
+        ' Scrolling wraps with period 128, the size of the grid.
+        If ScrollX < 0 Then ScrollX += 128
+        If ScrollZ < 0 Then ScrollZ += 128
+        If ScrollX > 127 Then ScrollX -= 128
+        If ScrollZ > 127 Then ScrollZ -= 128
 
         For i = 0 To 127
             For j = 0 To 127
 
                 GX = ScrollX + i
                 GZ = ScrollZ + j
-                ' VB Mod keeps the dividend's sign, so GX and GZ fall in 1..127 except 0 when the
-                ' sum is 0. For example, ScrollX 5 plus i 127 gives 132, which maps to 5.
-                GX = ((GX - 1) Mod 127) + 1
-                GZ = ((GZ - 1) Mod 127) + 1
+                ' Each source row and column lands on its own cell in 0..127. For example, ScrollX 5
+                ' plus i 127 gives 132, which maps to 4.
+                GX = GX Mod 128
+                GZ = GZ Mod 128
 
                 ShowHeight(GX, GZ) = Obstructions(i, j)
 

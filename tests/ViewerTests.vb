@@ -13,9 +13,9 @@ Public Class ViewerTests
                 Assert.NotEqual(0, R.Globals.GetTex(Name & R.Objs.Owner(Owner)))
             Next
         Next
-        ' Maps\basic.txt's flat base gives 0/5+3 = 3, which the start's (0, 1) offset leaves only in
-        ' row 0; elsewhere it sets the base itself, 0.
-        Assert.Equal(3, R.Land.GetLandHeight(10, 0))
+        ' Maps\basic.txt's flat base gives 0/5+3 = 3, and the start's (0, 1) offset then sets every
+        ' cell, row 0 too, to the base itself, 0.
+        Assert.Equal(0, R.Land.GetLandHeight(10, 0))
         Assert.Equal(0, R.Land.GetLandHeight(10, 10))
     End Sub
 
@@ -93,8 +93,8 @@ Public Class ViewerTests
         Tick()
         Assert.Equal(-36, R.Land.GetLandHeight(6, 8))
         Assert.Equal(13 + 4, R.Land.GetLandHeight(5, 7))
-        ' Scrolling wraps with period 127: cell 127 comes to cell 1.
-        Assert.Equal(-36, R.Land.GetLandHeight(1, 10))
+        ' Scrolling wraps with period 128: cell 127 comes to cell 0.
+        Assert.Equal(-36, R.Land.GetLandHeight(0, 10))
         For n As Integer = 0 To 2
             Dim P As TV_3DVECTOR = Meshes(n).GetPosition
             Assert.Equal({Before(n).x + 32, R.Land.Landscape.GetHeight(P.x, P.z), Before(n).z + 32}, {P.x, P.y, P.z})
