@@ -354,8 +354,8 @@ Public Class cObjects
         Obj(RetID).Mesh.SetLightingMode(CONST_TV_LIGHTINGMODE.TV_LIGHTING_NORMAL)
 
         ' World X is mirrored against the landscape width: X = 10 with width W gives W + 310, and
-        ' Z = 20 gives 320. The height is sampled at (X*16, Z*16) and raised by MeshSize.
-        Obj(RetID).Mesh.SetPosition(boss.Land.Landscape.GetLandRealWidth + 470 - (X * 16), boss.Land.Landscape.GetHeight(X * 16, Z * 16) + Obj(RetID).MeshSize, Z * 16)
+        ' Z = 20 gives 320. The height is sampled there and raised by MeshSize.
+        Obj(RetID).Mesh.SetPosition(boss.Land.Landscape.GetLandRealWidth + 470 - (X * 16), boss.Land.Landscape.GetHeight(boss.Land.Landscape.GetLandRealWidth + 470 - (X * 16), Z * 16) + Obj(RetID).MeshSize, Z * 16)
         ' This rotation overrides any set in the branches above. For example, Rotation 300 becomes
         ' 180.
         Obj(RetID).Mesh.SetRotation(0, (Rotation * 0.6), 0)

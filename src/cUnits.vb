@@ -106,7 +106,7 @@ Public Class cUnits
             If UType = E_UnitTypes.U_SHAMAN Then TexID = boss.Globals.GetTex("p_shaman" & boss.Objs.Owner(PlayerID))
 
             ' X is mirrored against the land width, so X 10 gives width + 540 - 160 = width + 380.
-            Unit(localid).Mesh = boss.Scene.CreateBillboard(TexID, boss.Land.Landscape.GetLandRealWidth + 540 - (X * 16), boss.Land.Landscape.GetHeight(X * 16, Z * 16), Z * 16 + 64, 64, 64, "unit" & localid)
+            Unit(localid).Mesh = boss.Scene.CreateBillboard(TexID, boss.Land.Landscape.GetLandRealWidth + 540 - (X * 16), boss.Land.Landscape.GetHeight(boss.Land.Landscape.GetLandRealWidth + 540 - (X * 16), Z * 16 + 64), Z * 16 + 64, 64, 64, "unit" & localid)
             Unit(localid).Mesh.SetLightingMode(1) : Unit(localid).Mesh.SetCullMode(1)
             Unit(localid).PlayerID = PlayerID
         End If

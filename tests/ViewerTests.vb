@@ -38,7 +38,7 @@ Public Class ViewerTests
     <Fact>
     Public Sub LoadPlacesTerrainAndEntries()
         ' Cell (5, 7) is 0, the rest 60: 60/6+3 = 13. Two lone zero bytes stand between entries.
-        Load(Level(Function(i, j) If(i = 5 And j = 7, 0S, 60S), Entry(1, 5, 0, 100, 60), New Byte() {0}, New Byte() {0}, Entry(9, 5, 0, 80, 40), Entry(2, 1, 1, 30, 20)))
+        Load(Level(Function(i, j) If(i = 5 And j = 7, 0S, 60S), Entry(1, 5, 0, 100, 60), New Byte() {0}, New Byte() {0}, Entry(9, 5, 0, 80, 40), Entry(2, 1, 1, 40, 20)))
         Assert.True(R.Land.Loaded)
         Assert.Equal(-36, R.Land.GetLandHeight(5, 7))
         Assert.Equal(13, R.Land.GetLandHeight(7, 5))
@@ -54,7 +54,7 @@ Public Class ViewerTests
         Assert.Equal({3584 + 470 - 80 * 16, 13, 40 * 16}, {Head.x, Head.y, Head.z})
         Assert.Equal(1, R.UnitMgr.NumberOfUnits)
         Dim Brave As TV_3DVECTOR = R.UnitMgr.Unit(1).Mesh.GetPosition
-        Assert.Equal({3584 + 540 - 30 * 16, 13, 20 * 16 + 64}, {Brave.x, Brave.y, Brave.z})
+        Assert.Equal({3584 + 540 - 40 * 16, 13, 20 * 16 + 64}, {Brave.x, Brave.y, Brave.z})
     End Sub
 
     <Fact>
