@@ -61,7 +61,7 @@ Public Class cBuildings
         Renderer = myboss
         Dim Template As TVMesh
         For lp As Integer = 0 To 3
-            For Each Key As String In New String() {"BuildingCol_Small", "BuildingCol_Big", "BuildingCol_SpyTrain", "BuildingCol_FWTrain", "BuildingCol_BoatHut", "BuildingCol_WarTower", "BuildingCol_BalloonHut"}
+            For Each Key As String In New String() {"BuildingCol_Small", "BuildingCol_Big", "BuildingCol_SpyTrain", "BuildingCol_FWTrain", "BuildingCol_WTrain", "BuildingCol_BoatHut", "BuildingCol_WarTower", "BuildingCol_BalloonHut"}
                 Template = Renderer.Scene.CreateMeshBuilder
                 Template.LoadXFile(Renderer.BasePath & Key & Renderer.Objs.Owner(lp))
                 Renderer.oManager.AddObject(Key & Renderer.Objs.Owner(lp), Template)
@@ -191,7 +191,7 @@ Public Class cBuildings
         End If
 
         If BType = E_BuildingType.BT_WTrain Then
-            Building(tID).Mesh = Renderer.oManager.GetObject("BuildingCol_BoatHut" & Renderer.Objs.Owner(PlayerID)).Duplicate
+            Building(tID).Mesh = Renderer.oManager.GetObject("BuildingCol_WTrain" & Renderer.Objs.Owner(PlayerID)).Duplicate
             Building(tID).Mesh.SetScale(422.5, 422.5, 422.5)
         End If
 
@@ -201,12 +201,12 @@ Public Class cBuildings
         End If
 
         If BType = E_BuildingType.BT_BoatHut Then
-            Building(tID).Mesh = Renderer.oManager.GetObject("BuildingCol_BalloonHut" & Renderer.Objs.Owner(PlayerID)).Duplicate
+            Building(tID).Mesh = Renderer.oManager.GetObject("BuildingCol_BoatHut" & Renderer.Objs.Owner(PlayerID)).Duplicate
             Building(tID).Mesh.SetScale(422.5, 422.5, 422.5)
         End If
 
         If BType = E_BuildingType.BT_BalloonHut Then
-            Building(tID).Mesh = Renderer.oManager.GetObject("BuildingCol_BoatHut" & Renderer.Objs.Owner(PlayerID)).Duplicate
+            Building(tID).Mesh = Renderer.oManager.GetObject("BuildingCol_BalloonHut" & Renderer.Objs.Owner(PlayerID)).Duplicate
             Building(tID).Mesh.SetScale(422.5, 422.5, 422.5)
         End If
 

@@ -127,7 +127,8 @@ Public Class cObjects
         TempMeshAry(43).LoadXFile(boss.BasePath & "\Spells\Landbridge\landbridge.x")
         TempMeshAry(44).LoadXFile(boss.BasePath & "\Spells\Swamp\swamp.x")
         ' These strings are the lookup keys. The mesh each one gets is fixed by the array index,
-        ' not by the key text.
+        ' not by the key text. No model is loaded for pillar4 to pillar6, which keep 29 to 31, and
+        ' the loads at 37 to 39 repeat those at 40 to 42 under no key.
         boss.oManager.AddObject("Tree1", TempMeshAry(0))
         boss.oManager.AddObject("Tree6", TempMeshAry(1))
         boss.oManager.AddObject("Tree10", TempMeshAry(2))
@@ -162,15 +163,15 @@ Public Class cObjects
         boss.oManager.AddObject("pillar5", TempMeshAry(30))
         boss.oManager.AddObject("pillar6", TempMeshAry(31))
         'Vehicles
-        boss.oManager.AddObject("Boat", TempMeshAry(32))
-        boss.oManager.AddObject("Balloon", TempMeshAry(33))
+        boss.oManager.AddObject("Boat", TempMeshAry(29))
+        boss.oManager.AddObject("Balloon", TempMeshAry(30))
         'Units
-        boss.oManager.AddObject("Shaman", TempMeshAry(34))
-        boss.oManager.AddObject("Brave", TempMeshAry(35))
-        boss.oManager.AddObject("Warrior", TempMeshAry(36))
-        boss.oManager.AddObject("Priest", TempMeshAry(37))
-        boss.oManager.AddObject("Firewarrior", TempMeshAry(38))
-        boss.oManager.AddObject("Spy", TempMeshAry(39))
+        boss.oManager.AddObject("Shaman", TempMeshAry(31))
+        boss.oManager.AddObject("Brave", TempMeshAry(32))
+        boss.oManager.AddObject("Warrior", TempMeshAry(33))
+        boss.oManager.AddObject("Priest", TempMeshAry(34))
+        boss.oManager.AddObject("Firewarrior", TempMeshAry(35))
+        boss.oManager.AddObject("Spy", TempMeshAry(36))
         'Spells
         boss.oManager.AddObject("Catapult", TempMeshAry(40))
         boss.oManager.AddObject("Pyro", TempMeshAry(41))
@@ -331,7 +332,7 @@ Public Class cObjects
         End If
         If ObjType = E_ObjectType.OT_StoneHead Then
             If ObjSubType = E_ObjectSubType.OST_Type1 Then
-                Obj(RetID).Mesh = boss.oManager.GetObject("Tree14").Duplicate
+                Obj(RetID).Mesh = boss.oManager.GetObject("sHead2").Duplicate
                 ' Uniform scale 332.3.
                 Obj(RetID).Mesh.SetScale(3.323 * 100, 3.323 * 100, 3.323 * 100)
                 Obj(RetID).Mesh.SetRotation(0, Rotation, 0)

@@ -58,6 +58,21 @@ Public Class ViewerTests
     End Sub
 
     <Fact>
+    Public Sub EntriesTakeTheirOwnTemplates()
+        ' Templates told apart by the floor grids they hold: n by 1 cells give (n + 1) * 2 vertices.
+        Dim Names As String() = {"BuildingCol_WTrain" & R.Objs.Owner(0), "BuildingCol_BoatHut" & R.Objs.Owner(0), "BuildingCol_BalloonHut" & R.Objs.Owner(0), "sHead2", "Tree14"}
+        R.oManager = New ObjectManager
+        For n As Integer = 1 To Names.Length
+            Dim Template As TVMesh = R.Scene.CreateMeshBuilder
+            Template.AddFloorGrid(0, 0, 0, 1, 1, n, 1, 0)
+            R.oManager.AddObject(Names(n - 1), Template)
+        Next
+        ' A warrior training, a boat hut, a balloon hut and a stone head.
+        Load(Level(Function(i, j) 60S, Entry(7, 2, 0, 100, 60), Entry(13, 2, 0, 60, 60), Entry(15, 2, 0, 100, 20), Entry(9, 5, 0, 80, 40)))
+        Assert.Equal({4, 6, 8, 10}, R.BuildMgr.Building.Skip(1).Select(Function(b) b.Mesh.GetVertexCount).Concat({R.Objs.Obj(1).Mesh.GetVertexCount}))
+    End Sub
+
+    <Fact>
     Public Sub CancelledDialogLoadsNothing()
         Load("")
         Tick()
