@@ -154,7 +154,8 @@ Public Class cBuildings
         tID = GetFreeBuildingID()
         ' Types with no model branch below (None, Destroyed, Campfire, Valut, Prison) keep this
         ' empty mesh.
-        Building(tID).Mesh = Renderer.Scene.CreateMeshBuilder()
+        Dim Blank As TVMesh = Renderer.Scene.CreateMeshBuilder()
+        Building(tID).Mesh = Blank
         Building(tID).Free = False
         Building(tID).PlayerID = PlayerID
 
@@ -215,6 +216,9 @@ Public Class cBuildings
             Building(tID).Mesh = Renderer.oManager.GetObject("BuildingCol_RS_Pillar").Duplicate
             Building(tID).Mesh.SetScale(12.5, 12.5, 12.5)
         End If
+
+        ' A branch above that took a template leaves the empty mesh unused.
+        If Building(tID).Mesh IsNot Blank Then Blank.Destroy()
 
         ' The slot id makes the name unique among live slots, for example "BUILDING3".
         Building(tID).Mesh.SetMeshName("BUILDING" & tID)

@@ -307,7 +307,8 @@ Public Class cObjects
         Dim RetID As Integer
         RetID = GetFreeObjectID()
         Obj(RetID).Free = False
-        Obj(RetID).Mesh = boss.Scene.CreateMeshBuilder()
+        Dim Blank As TVMesh = boss.Scene.CreateMeshBuilder()
+        Obj(RetID).Mesh = Blank
         If ObjType = E_ObjectType.OT_Tree Then
             If ObjSubType = E_ObjectSubType.OST_Type1 Then
                 ' Duplicate gives each placement its own mesh, so FlushAllObjects can destroy it
@@ -349,6 +350,8 @@ Public Class cObjects
             Obj(RetID).Mesh.SetScale(5, 5, 5)
             Obj(RetID).BaseScale = 5.0!
         End If
+        ' A branch above that took a template leaves the blank mesh unused.
+        If Obj(RetID).Mesh IsNot Blank Then Blank.Destroy()
         ' RetID keeps mesh names unique, for example EnvObject12.
         Obj(RetID).Mesh.SetMeshName("EnvObject" & CStr(RetID))
         Obj(RetID).Mesh.SetCullMode(CONST_TV_CULLING.TV_BACK_CULL)
