@@ -44,7 +44,7 @@ Public Class cAtmosphere
         With SkyAtmosphere
 
             .Fog_Enable(True)
-            .Fog_SetType(CONST_TV_FOG.TV_FOG_LINEAR, CONST_TV_FOGTYPE.TV_FOG_PIXEL)
+            .Fog_SetType(CONST_TV_FOG.TV_FOG_EXP, CONST_TV_FOGTYPE.TV_FOG_PIXEL)
             .Fog_SetParameters(0, 0, 0.00038461538)
 
         End With
@@ -66,7 +66,7 @@ Public Class cAtmosphere
             m_Cloud(CTR).CloudMesh = Renderer.Scene.CreateMeshBuilder()
             m_Cloud(CTR).CloudMesh.CreateSphere(3500, 16, 16)
             m_Cloud(CTR).CloudMesh.SetTexture(CloudTex(CTR))
-            m_Cloud(0).CloudMesh.SetAlphaTest(True, 2)
+            m_Cloud(CTR).CloudMesh.SetAlphaTest(True, 2)
             m_Cloud(CTR).CloudMesh.SetBlendingMode(CONST_TV_BLENDINGMODE.TV_BLEND_ALPHA)
             ' Rnd with a positive argument returns the next value in [0, 1). That gives an X speed
             ' in [0, 0.002) and a Y speed in [0, 0.0009).
@@ -126,7 +126,7 @@ Public Class cAtmosphere
         For CTR = 0 To 1
             ' The texture offset grows with engine ticks. For example, speed 0.001 at TickCount
             ' 10000 gives 0.001 * 20 = 0.02.
-            m_Cloud(CTR).CloudMesh.SetTextureModTranslationScale(m_Cloud(0).ScrollSpeedX * (Renderer.Engine.TickCount * 0.002), m_Cloud(0).ScrollSpeedY * (Renderer.Engine.TickCount * 0.002))
+            m_Cloud(CTR).CloudMesh.SetTextureModTranslationScale(m_Cloud(CTR).ScrollSpeedX * (Renderer.Engine.TickCount * 0.002), m_Cloud(CTR).ScrollSpeedY * (Renderer.Engine.TickCount * 0.002))
             m_Cloud(CTR).CloudMesh.Render()
 
         Next

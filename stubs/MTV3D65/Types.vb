@@ -58,7 +58,7 @@ Public Enum CONST_TV_CULLING
 End Enum
 
 Public Enum CONST_TV_FOG
-    TV_FOG_LINEAR
+    TV_FOG_EXP
 End Enum
 
 Public Enum CONST_TV_FOGTYPE
