@@ -150,61 +150,64 @@ Public Class cLands
 
         a = New IO.FileStream(FileName, IO.FileMode.Open)
         b = New IO.BinaryReader(a)
+        Try
 
-        ' Reads 128*128 Int16 values, 32768 bytes, with rows stored from 127 down to 0.
-        For i As Integer = 127 To 0 Step -1
-            For j As Integer = 0 To 127
-                Obstructions(i, j) = b.ReadInt16
+            ' Reads 128*128 Int16 values, 32768 bytes, with rows stored from 127 down to 0.
+            For i As Integer = 127 To 0 Step -1
+                For j As Integer = 0 To 127
+                    Obstructions(i, j) = b.ReadInt16
+                Next
             Next
-        Next
 
-        For i As Integer = 127 To 0 Step -1
-            For j As Integer = 0 To 127
-                If Obstructions(i, j) = 0 Then
-                    ' Storing -36 back means OffsetLandPoints treats these cells as sunk below the
-                    ' base as well.
-                    Obstructions(i, j) = -36
-                    SetLandHeight(i, j, (Obstructions(i, j) + Base(i, j)))
-                Else
-                    ' For example, an obstruction of 60 on a base of 10 gives 60/6+3+10 = 23.
-                    SetLandHeight(i, j, CSng((Obstructions(i, j) / 6) + 3 + Base(i, j)))
+            For i As Integer = 127 To 0 Step -1
+                For j As Integer = 0 To 127
+                    If Obstructions(i, j) = 0 Then
+                        ' Storing -36 back means OffsetLandPoints treats these cells as sunk below the
+                        ' base as well.
+                        Obstructions(i, j) = -36
+                        SetLandHeight(i, j, (Obstructions(i, j) + Base(i, j)))
+                    Else
+                        ' For example, an obstruction of 60 on a base of 10 gives 60/6+3+10 = 23.
+                        SetLandHeight(i, j, CSng((Obstructions(i, j) / 6) + 3 + Base(i, j)))
+                    End If
+                Next
+            Next
+
+            Landscape.FlushHeightChanges()
+
+            Dim x As Byte
+
+            a.Seek(81987, IO.SeekOrigin.Begin)
+
+            For i As Integer = 0 To 2000
+                x = b.ReadByte
+                ' A zero byte is consumed on its own. So the 2001 passes scan a variable number of
+                ' bytes.
+                If x <> 0 Then
+                    ReDim Preserve Unit(UnitCount)
+                    Unit(UnitCount).UnitID = x
+                    Unit(UnitCount).UnitID2 = b.ReadByte
+                    Unit(UnitCount).UnitPlayer = b.ReadByte
+                    Unit(UnitCount).Extra1 = b.ReadByte
+                    Unit(UnitCount).PositionY = b.ReadByte
+                    Unit(UnitCount).Extra2 = b.ReadByte
+                    Unit(UnitCount).PositionX = b.ReadByte
+                    Unit(UnitCount).Extra3 = b.ReadByte
+                    Unit(UnitCount).Direction = b.ReadByte
+                    ReDim Unit(UnitCount).ExtraInfo(45)
+                    For j As Integer = 0 To 45
+                        Unit(UnitCount).ExtraInfo(j) = b.ReadByte
+                    Next
+                    UnitCount += 1
                 End If
             Next
-        Next
 
-        Landscape.FlushHeightChanges()
+            Loaded = True
 
-        Dim x As Byte
-
-        a.Seek(81987, IO.SeekOrigin.Begin)
-
-        For i As Integer = 0 To 2000
-            x = b.ReadByte
-            ' A zero byte is consumed on its own. So the 2001 passes scan a variable number of
-            ' bytes.
-            If x <> 0 Then
-                ReDim Preserve Unit(UnitCount)
-                Unit(UnitCount).UnitID = x
-                Unit(UnitCount).UnitID2 = b.ReadByte
-                Unit(UnitCount).UnitPlayer = b.ReadByte
-                Unit(UnitCount).Extra1 = b.ReadByte
-                Unit(UnitCount).PositionY = b.ReadByte
-                Unit(UnitCount).Extra2 = b.ReadByte
-                Unit(UnitCount).PositionX = b.ReadByte
-                Unit(UnitCount).Extra3 = b.ReadByte
-                Unit(UnitCount).Direction = b.ReadByte
-                ReDim Unit(UnitCount).ExtraInfo(45)
-                For j As Integer = 0 To 45
-                    Unit(UnitCount).ExtraInfo(j) = b.ReadByte
-                Next
-                UnitCount += 1
-            End If
-        Next
-
-        Loaded = True
-
-        b.Close()
-        a.Close()
+        Finally
+            b.Close()
+            a.Close()
+        End Try
 
     End Sub
 
