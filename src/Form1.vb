@@ -12,7 +12,7 @@ Public Class Form1
     End Sub
 
     Private Sub LoadButton_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles LoadButton.Click
-        MapDialog.ShowDialog()
+        If MapDialog.ShowDialog() <> DialogResult.OK Then Exit Sub
         ' An empty FileName means no file was chosen.
         If MapDialog.FileName = String.Empty Then Exit Sub
         Renderer.LoadMap(MapDialog.FileName)
