@@ -46,7 +46,7 @@ Public Class cLands
 
     Public Loaded As Boolean
 
-    Dim TX As MTV3D65.TVMesh
+    Dim CursorGrid As MTV3D65.TVMesh
 
     Dim Boss As cRenderer
 
@@ -64,7 +64,6 @@ Public Class cLands
         Dim ii As Integer
         Dim x As Single
         Dim z As Single
-        Dim y As Single
 
         Dim nx As Single
         Dim ny As Single
@@ -72,40 +71,35 @@ Public Class cLands
         Dim tu As Single
         Dim tv As Single
         Dim tu2 As Single
+        Dim tv2 As Single
         Dim col As Integer
 
-        Dim CopyOfBoxID As Integer
-        Dim CopyOfGosID7 As Integer
+        Dim CursorGridTex As Integer
+        Dim LandTex As Integer
 
-        CopyOfBoxID = Boss.TextureFactory.LoadTexture(Boss.BasePath & "GridMarker5b.bmp", "CursorGrid")
-        CopyOfGosID7 = Boss.TextureFactory.LoadTexture(Boss.BasePath & "LandTest.bmp", "LandTexture")
+        CursorGridTex = Boss.TextureFactory.LoadTexture(Boss.BasePath & "GridMarker5b.bmp", "CursorGrid")
+        LandTex = Boss.TextureFactory.LoadTexture(Boss.BasePath & "LandTest.bmp", "LandTexture")
 
-        Landscape.SetTexture(CopyOfGosID7)
+        Landscape.SetTexture(LandTex)
         Landscape.SetTextureScale(10, 10)
 
-        TX = Boss.Scene.CreateMeshBuilder("CursorGrid")
-        TX.AddFloorGrid(0, 0, 0, Landscape.GetLandRealWidth, Landscape.GetLandRealHeight, 4, 4, 4)
-        TX.SetLightingMode(CONST_TV_LIGHTINGMODE.TV_LIGHTING_NORMAL)
-        TX.SetMaterial(MaterialID)
+        CursorGrid = Boss.Scene.CreateMeshBuilder("CursorGrid")
+        CursorGrid.AddFloorGrid(0, 0, 0, Landscape.GetLandRealWidth, Landscape.GetLandRealHeight, 4, 4, 4)
+        CursorGrid.SetLightingMode(CONST_TV_LIGHTINGMODE.TV_LIGHTING_NORMAL)
+        CursorGrid.SetMaterial(MaterialID)
 
-        Dim j As Integer
+        Dim VertexCount As Integer
 
-        j = TX.GetVertexCount
-        Dim Loopy As Integer
-        Loopy = 0
+        VertexCount = CursorGrid.GetVertexCount
 
-        For ii = Loopy To j - 1
-            TX.GetVertex(ii, x, 0, y, z, nx, ny, nz, tu, tv, tu2, col)
-            Dim loc As TV_3DVECTOR
-            loc.x = x
-            loc.z = y
-            loc.y = GetLandBaseHeight(x, y)
+        For ii = 0 To VertexCount - 1
+            CursorGrid.GetVertex(ii, x, 0, z, nx, ny, nz, tu, tv, tu2, tv2, col)
             ' Each grid vertex is lifted 4 units above the base height beneath it.
-            TX.SetVertex(ii, x, loc.y + 4, y, z, nx, ny, nz, tu, tv, tu2, col)
+            CursorGrid.SetVertex(ii, x, GetLandBaseHeight(x, z) + 4, z, nx, ny, nz, tu, tv, tu2, tv2, col)
         Next
 
-        TX.SetTexture(CopyOfBoxID)
-        TX.SetTextureModEnable(True)
+        CursorGrid.SetTexture(CursorGridTex)
+        CursorGrid.SetTextureModEnable(True)
 
     End Sub
 
@@ -238,11 +232,11 @@ Public Class cLands
 
     Public Sub Render()
         Landscape.Render()
-        TX.Render()
+        CursorGrid.Render()
     End Sub
 
     Public Sub OffsetTexts(ByVal x As Single, ByVal z As Single)
-        TX.SetTextureModTranslationScale(x, z)
+        CursorGrid.SetTextureModTranslationScale(x, z)
     End Sub
 
     Public Sub OffsetLandPoints(ByVal OffsetX As Integer, ByVal OffsetZ As Integer)
@@ -295,7 +289,7 @@ Public Class cLands
     End Sub
 
     Function GetLandHeight(ByVal X As Integer, ByVal Z As Integer) As Integer
-        Return CInt(Landscape.GetHeight(CSng(X * 32), CSng(Z * 32)))
+        Return CInt(Landscape.GetHeight(X * 32, Z * 32))
     End Function
 
     Function GetLandBaseHeight(ByVal X As Integer, ByVal Z As Integer) As Integer
@@ -309,7 +303,7 @@ Public Class cLands
     End Function
 
     Sub SetLandHeight(ByVal X As Integer, ByVal Z As Integer, ByVal NewHeight As Single)
-        Landscape.SetHeight(CSng(X * 32), CSng(Z * 32), NewHeight, True, True)
+        Landscape.SetHeight(X * 32, Z * 32, NewHeight, True, True)
     End Sub
 
 End Class
