@@ -302,8 +302,6 @@ Public Class cObjects
     ''' </summary>
     Public Sub CreateObject(ByVal ObjType As E_ObjectType, ByVal ObjSubType As E_ObjectSubType, ByVal X As Integer, ByVal Z As Integer, ByVal Rotation As Integer, Optional ByVal StoneID As Integer = -1)
 
-        X = X
-        Z = Z
         Dim RetID As Integer
         RetID = GetFreeObjectID()
         Obj(RetID).Free = False
@@ -353,7 +351,7 @@ Public Class cObjects
         ' A branch above that took a template leaves the blank mesh unused.
         If Obj(RetID).Mesh IsNot Blank Then Blank.Destroy()
         ' RetID keeps mesh names unique, for example EnvObject12.
-        Obj(RetID).Mesh.SetMeshName("EnvObject" & CStr(RetID))
+        Obj(RetID).Mesh.SetMeshName("EnvObject" & RetID)
         Obj(RetID).Mesh.SetCullMode(CONST_TV_CULLING.TV_BACK_CULL)
         Obj(RetID).Mesh.SetLightingMode(CONST_TV_LIGHTINGMODE.TV_LIGHTING_NORMAL)
 
