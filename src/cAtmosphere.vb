@@ -85,7 +85,7 @@ Public Class cAtmosphere
 
     Public Sub InitLight()
 
-        Dim DirVectorT As TV_3DVECTOR
+        Dim PointLightPos As TV_3DVECTOR
 
         Dim DirLightT As TV_LIGHT
         With DirLightT
@@ -98,12 +98,12 @@ Public Class cAtmosphere
         ' The direction (-1, -2, -1) points down and diagonally across the map.
         DirLight = Renderer.LightEngine.CreateLight(DirLightT, "LoadLevel->Dirlight")
 
-        DirVectorT.x = 8096
-        DirVectorT.y = 6200
-        DirVectorT.z = 8096
+        PointLightPos.x = 8096
+        PointLightPos.y = 6200
+        PointLightPos.z = 8096
 
         ' A point light at (8096, 6200, 8096) with range 38000.
-        Renderer.LightEngine.CreatePointLight(DirVectorT, 0.2, 0.2, 0.2, 38000, "LightPoint", 0.39)
+        Renderer.LightEngine.CreatePointLight(PointLightPos, 0.2, 0.2, 0.2, 38000, "LightPoint", 0.39)
         Renderer.LightEngine.SetLightProperties(Renderer.Globals.GetLight("LightPoint"), True, True, True)
 
         With Renderer.MaterialFactory

@@ -79,34 +79,34 @@ Public Class cBuildings
     ''' </summary>
     Public Sub OffsetBuildingPoints(ByVal OffsetX As Integer, ByVal OffsetZ As Integer)
 
-        Dim mThings As TV_3DVECTOR
+        Dim Pos As TV_3DVECTOR
 
-        For cThing = 1 To NumberOfBuildings
+        For BuildingCTR = 1 To NumberOfBuildings
 
-            If Not Building(cThing).Mesh Is Nothing Then
+            If Not Building(BuildingCTR).Mesh Is Nothing Then
 
-                mThings = Building(cThing).Mesh.GetPosition
+                Pos = Building(BuildingCTR).Mesh.GetPosition
 
                 ' World position / 32 gives a cell. For example, 3696 / 32 = 115.5.
-                mThings.x = mThings.x / 32
-                mThings.z = mThings.z / 32
+                Pos.x = Pos.x / 32
+                Pos.z = Pos.z / 32
 
-                If OffsetX = 1 Then mThings.x = mThings.x + 1
-                If OffsetX = 2 Then mThings.x = mThings.x - 1
-                If OffsetZ = 1 Then mThings.z = mThings.z + 1
-                If OffsetZ = 2 Then mThings.z = mThings.z - 1
+                If OffsetX = 1 Then Pos.x = Pos.x + 1
+                If OffsetX = 2 Then Pos.x = Pos.x - 1
+                If OffsetZ = 1 Then Pos.z = Pos.z + 1
+                If OffsetZ = 2 Then Pos.z = Pos.z - 1
 
                 ' Wraps around within 1..127. For example, x 127 + 1 = 128 becomes 1, and 1 - 1 =
                 ' 0 becomes 127.
-                If mThings.x > 127 Then mThings.x = 1
-                If mThings.x < 1 Then mThings.x = 127
+                If Pos.x > 127 Then Pos.x = 1
+                If Pos.x < 1 Then Pos.x = 127
 
-                If mThings.z > 127 Then mThings.z = 1
-                If mThings.z < 1 Then mThings.z = 127
+                If Pos.z > 127 Then Pos.z = 1
+                If Pos.z < 1 Then Pos.z = 127
 
                 ' The mesh is re-seated on the terrain height at its new point, not at the
                 ' flattened height.
-                Building(cThing).Mesh.SetPosition(mThings.x * 32, Renderer.Land.Landscape.GetHeight(mThings.x * 32, mThings.z * 32), mThings.z * 32)
+                Building(BuildingCTR).Mesh.SetPosition(Pos.x * 32, Renderer.Land.Landscape.GetHeight(Pos.x * 32, Pos.z * 32), Pos.z * 32)
             End If
 
         Next
@@ -118,9 +118,9 @@ Public Class cBuildings
     ''' </summary>
     Public Sub Render()
 
-        For cThing = 1 To NumberOfBuildings
-            If Building(cThing).Free = False Then
-                Building(cThing).Mesh.Render()
+        For BuildingCTR = 1 To NumberOfBuildings
+            If Building(BuildingCTR).Free = False Then
+                Building(BuildingCTR).Mesh.Render()
             End If
         Next
 
@@ -132,11 +132,11 @@ Public Class cBuildings
     ''' </summary>
     Public Sub FlushAllBuildings()
 
-        For cThing = 1 To NumberOfBuildings
-            If Not Building(cThing).Mesh Is Nothing Then
-                Building(cThing).Mesh.Destroy()
-                Building(cThing).Mesh = Nothing
-                Building(cThing).Free = True
+        For BuildingCTR = 1 To NumberOfBuildings
+            If Not Building(BuildingCTR).Mesh Is Nothing Then
+                Building(BuildingCTR).Mesh.Destroy()
+                Building(BuildingCTR).Mesh = Nothing
+                Building(BuildingCTR).Free = True
             End If
         Next
         NumberOfBuildings = 0

@@ -6,7 +6,7 @@ Public Class cUnits
     Private boss As cRenderer
     Public NumberOfUnits As Integer
     Public Unit() As Unit_S
-    Private um As MTV3D65.TVScreen2DImmediate = New MTV3D65.TVScreen2DImmediate
+    Private Screen2D As MTV3D65.TVScreen2DImmediate = New MTV3D65.TVScreen2DImmediate
 
     Public Enum E_UnitTypes As Integer
         U_BRAVE = 1
@@ -52,7 +52,7 @@ Public Class cUnits
     End Sub
 
     Public Sub OffsetUnitPoints(ByVal OffsetX As Integer, ByVal OffsetZ As Integer)
-        Dim tmppos As MTV3D65.TV_3DVECTOR
+        Dim tmpPos As MTV3D65.TV_3DVECTOR
         ' Moves every unit one cell on the 127 by 127 grid. An offset of 1 adds a cell, 2
         ' subtracts one, and any other value leaves that axis alone.
         For lp As Integer = 1 To NumberOfUnits
