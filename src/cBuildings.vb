@@ -67,9 +67,8 @@ Public Class cBuildings
                 Renderer.oManager.AddObject(Key & Renderer.Objs.Owner(lp), Template)
             Next
         Next
-        Template = Renderer.Scene.CreateMeshBuilder
-        Template.LoadXFile(Renderer.BasePath & "\buildings\pillar\pillar.x")
-        Renderer.oManager.AddObject("BuildingCol_RS_Pillar", Template)
+        ' The pillar is the model that LoadGameObjects already loaded as pillar1.
+        Renderer.oManager.AddObject("BuildingCol_RS_Pillar", Renderer.oManager.GetObject("pillar1"))
     End Sub
 
     ''' <summary>
